@@ -127,7 +127,7 @@ Send_SDO:
             If IDX = &H6200 Then
                 dout = 0
                 If size <> 1 Then
-                    err = &H6070010UI : size = 4 : data = System.BitConverter.GetBytes(err)
+                    err = &H6070010UI : size = 4 : data = System.BitConverter.GetBytes(err) : GoTo Write_SDO_Handler
                 End If
                 Select Case SIDX
                     Case 0
@@ -267,6 +267,7 @@ Write_SDO_Handler:
         ' Btn_Shutdown sits at the same position beneath Btn_Initial, so hiding Btn_Initial
         ' uncovers it.
         Btn_Initial.Enabled = False : Btn_Initial.Visible = False : Btn_Shutdown.Enabled = True
+        Btn_Clear.Enabled = True
 
         ' The delegates are kept in fields so they stay referenced for as long as they are
         ' installed.
@@ -319,6 +320,7 @@ Write_SDO_Handler:
 
         Combo_Slot.Enabled = True : Combo_Baud.Enabled = True : Combo_Node.Enabled = True
         Btn_Initial.Enabled = True : Btn_Initial.Visible = True : Btn_Shutdown.Enabled = False
+        Btn_Clear.Enabled = False
         ' This raises the change handler, so NODE goes back to 1.
         Combo_Node.SelectedIndex = 0
         List_Monitor.Items.Clear()

@@ -122,12 +122,30 @@ Public Class Form1Tests
         Assert.True(Find(Of ComboBox)("Combo_Slot").Enabled)
         Assert.True(Find(Of ComboBox)("Combo_Node").Enabled)
         Assert.True(Find(Of Button)("Btn_Initial").Visible)
+        Assert.False(Find(Of Button)("Btn_Clear").Enabled)
         Assert.Empty(Monitor())
         Dim before = screen.ToString()
         keys.Lines.Add("605 40 00 60 01 00 00 00 00")
         RunUntil(Function() keys.Lines.Count = 0)
         Thread.Sleep(300)
         Assert.Equal(before, screen.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub ClearIsEnabledByInitialMasterAndEmptiesTheMonitorList()
+        Start(5)
+        Send("185 R")
+        Find(Of Button)("Btn_Clear").PerformClick()
+        Assert.Empty(Monitor())
+    End Sub
+
+    <Fact>
+    Public Sub AnSdoWriteOfTheWrongSizeIsAbortedAndLeavesTheOutputs()
+        Start(5)
+        Send("605 2F 00 62 01 5A 00 00 00")
+        Assert.Equal("SDO Abort 6200-01: 10 00 07 06", Send("605 2B 00 62 01 11 22 00 00"))
+        Shows("585 80 00 62 01 10 00 07 06")
+        Assert.Equal("SDO Read 6200-01: 5A", Send("605 40 00 62 01 00 00 00 00"))
     End Sub
 
     <Fact>
