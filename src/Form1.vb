@@ -210,6 +210,8 @@ Write_SDO_Handler:
             If COBID = &H180 + NODE Then
                 Din = 0
                 pac_ReadDI(HPORT, 2, 16, Din)
+                data = BitConverter.GetBytes(Din) : size = 2
+                I87123_ResponseMasterPDO(ST_NODE, COBID, size, data)
                 text = "PDO " & COBID.ToString("X3") & " Remote:"
                 If size <> 0 Then
                     For i = 0 To size - 1
@@ -233,6 +235,7 @@ Write_SDO_Handler:
 
     Private Sub Form1_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         I87123_ShutdownMaster(SLOT)
+        uart_Close(HPORT)
     End Sub
 
     Private Sub Combo_Slot_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Combo_Slot.SelectedIndexChanged

@@ -140,6 +140,13 @@ Namespace I87123W_Net
             Return 0
         End Function
 
+        ' Answers the remote request being served with the PDO's data.
+        Public Shared Function I87123_ResponseMasterPDO(ByVal slot As Byte, ByVal cobId As UInt16, ByVal size As Byte, ByVal data As Byte()) As UInt16
+            If Not Ready(slot) OrElse serving <> EventKind.RemotePdo Then Return Failed
+            Console.WriteLine(cobId.ToString("X3") & " " & BitConverter.ToString(data, 0, size).Replace("-", " "))
+            Return 0
+        End Function
+
         Private Shared Function Install(Of T)(ByVal slot As Byte, ByVal isr As T, ByRef installed As T) As UInt16
             If Not Ready(slot) Then Return Failed
             installed = isr

@@ -11,6 +11,10 @@ Namespace WinPacNet
             Return New IntPtr(1)
         End Function
 
+        Public Shared Function uart_Close(ByVal port As IntPtr) As Boolean
+            Return True
+        End Function
+
         Public Shared Sub pac_ReadDI(ByVal port As IntPtr, ByVal slot As Integer, ByVal channels As Integer, ByRef value As UInt32)
             UInt32.TryParse(Environment.GetEnvironmentVariable("WINPAC_DI"), NumberStyles.HexNumber, CultureInfo.InvariantCulture, value)
             value = value And ChannelMask(channels)

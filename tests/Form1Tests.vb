@@ -109,9 +109,10 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub ARemoteRequestIsNoted()
+    Public Sub ARemoteRequestIsAnsweredWithTheInputs()
         Start(5)
-        Assert.Equal("PDO 185 Remote:", Send("185 R"))
+        Assert.Equal("PDO 185 Remote: 34 12", Send("185 R"))
+        Shows("185 34 12")
     End Sub
 
     <Fact>
