@@ -133,19 +133,18 @@ Send_SDO:
                     Case 0
                         err = &H6010002UI : size = 4 : data = System.BitConverter.GetBytes(err) : GoTo Write_SDO_Handler
                     Case 1
-                        ' Slot 1 and 16 channels are the same as DO_MODULE_SLOT and DO_TOTAL_CH.
-                        pac_ReadDO(HPORT, 1, 16, dout)
+                        pac_ReadDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, dout)
                         s = data(0)
                         ' And binds tighter than Or, so the upper bits are kept and only the low
                         ' byte changes: dout &H1234 with s &HAB gives &H12AB.
                         dout = dout And &HFFFFFF00 Or (s And &HFF)
-                        pac_WriteDO(HPORT, 1, 16, dout)
+                        pac_WriteDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, dout)
                     Case 2
-                        pac_ReadDO(HPORT, 1, 16, dout)
+                        pac_ReadDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, dout)
                         d = data(0)
                         ' Only bits 8-15 change: dout &H1234 with d &HAB gives &HAB34.
                         dout = (dout And &HFFFF00FF) Or ((d << 8) And &HFF00)
-                        pac_WriteDO(HPORT, 1, 16, dout)
+                        pac_WriteDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, dout)
                     Case Else
                         err = &H6090011UI : size = 4 : data = System.BitConverter.GetBytes(err) : GoTo Write_SDO_Handler
                 End Select
@@ -187,7 +186,7 @@ Write_SDO_Handler:
                 ' ToUInt32 reads bytes 0-3 whatever size is; data holds nine bytes, so the read
                 ' stays in bounds.
                 dout = BitConverter.ToUInt32(data, 0)
-                pac_WriteDO(HPORT, 1, 16, dout)
+                pac_WriteDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, dout)
                 text = "PDO " & COBID.ToString("X3") & " Output:"
                 For i = 0 To size - 1
                     text &= " " & data(i).ToString("X2")
@@ -209,7 +208,7 @@ Write_SDO_Handler:
             ' With NODE 5 this matches COB-ID &H185.
             If COBID = &H180 + NODE Then
                 Din = 0
-                pac_ReadDI(HPORT, 2, 16, Din)
+                pac_ReadDI(HPORT, DI_MODULE_SLOT, DI_TOTAL_CH, Din)
                 data = BitConverter.GetBytes(Din) : size = 2
                 I87123_ResponseMasterPDO(ST_NODE, COBID, size, data)
                 text = "PDO " & COBID.ToString("X3") & " Remote:"
