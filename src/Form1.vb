@@ -42,7 +42,7 @@ Partial Public Class Form1
         Dim SIDX As Byte
         Dim size As Byte
         Dim di As UInt32
-        Dim cnt As Integer
+        Dim dout As Integer
         Dim text As String
         Dim i As UInt16
         RETURN_ERR = I87123_GetMasterReadSDOEvent(ST_NODE, IDX, SIDX)
@@ -65,16 +65,16 @@ Partial Public Class Form1
                         err = &H6090011UI : size = 4 : data = System.BitConverter.GetBytes(err) : GoTo Send_SDO
                 End Select
             ElseIf IDX = &H6200 Then
-                cnt = 0
+                dout = 0
                 Select Case SIDX
                     Case 0
                         size = 1 : data(0) = 2
                     Case 1
-                        size = 1 : pac_ReadDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, cnt)
-                        data(0) = Convert.ToByte(cnt And &HFF)
+                        size = 1 : pac_ReadDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, dout)
+                        data(0) = Convert.ToByte(dout And &HFF)
                     Case 2
-                        size = 1 : pac_ReadDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, cnt)
-                        data(0) = Convert.ToByte((cnt >> 8) And &HFF)
+                        size = 1 : pac_ReadDO(HPORT, DO_MODULE_SLOT, DO_TOTAL_CH, dout)
+                        data(0) = Convert.ToByte((dout >> 8) And &HFF)
                     Case Else
                         err = &H6090011UI : size = 4 : data = System.BitConverter.GetBytes(err) : GoTo Send_SDO
                 End Select
